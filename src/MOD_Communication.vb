@@ -222,7 +222,7 @@ Device_Close:
         On Error Resume Next
         ' Invoke runs the update on the form's thread and waits for it. If the form is not open,
         ' the error is skipped and nothing is shown.
-        Dim mainform As FRM_Main = My.Application.OpenForms.Item("Frm_Main")
+        Dim mainform As FRM_Main = My.Application.OpenForms.Item("FRM_Main")
         mainform.Invoke(New FRM_Main.setcallback_Conn(AddressOf mainform.updateframe), LED, Status)
 
     End Sub
@@ -281,7 +281,7 @@ Device_Close:
 
     Sub Read_Device()
         On Error Resume Next
-        Dim mainform As FRM_Main = My.Application.OpenForms.Item("Frm_Main")
+        Dim mainform As FRM_Main = My.Application.OpenForms.Item("FRM_Main")
         Dim status_for_buffer As Integer
         Dim inputbuffer_before As Integer
         Dim threshold_crossed As Integer
