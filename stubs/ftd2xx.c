@@ -73,7 +73,7 @@ static void usable_gains(void)
     char text[8] = "G";
     int level, n = 1;
     for (level = 1; level <= 6; level++)
-        if (dark_measured < full_scale[level])
+        if (dark_measured < full_scale[level] * (level <= 3 ? 1000 : 1))
             text[n++] = (char)('0' + level);
     text[n] = 0;
     answer(text);

@@ -116,6 +116,13 @@ Public Class Desktop
         Next
     End Sub
 
+    ''' <summary>Types a wavelength into its box, presses Enter and waits for the meter's correction.</summary>
+    Friend Shared Sub Wavelength(nm As String)
+        Type(Main.ToolStripTextBox1.TextBox, nm)
+        Raise(Main.ToolStripTextBox1.TextBox, "OnKeyPress", New KeyPressEventArgs(ChrW(13)))
+        Assert.True(WaitFor(Function() Not break))
+    End Sub
+
     Friend Shared Sub Raise(box As Control, handler As String, e As EventArgs)
         GetType(Control).GetMethod(handler, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(box, {e})
     End Sub
