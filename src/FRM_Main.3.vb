@@ -186,13 +186,14 @@ Partial Public Class FRM_Main
 
             Dim file_stream As New StreamReader(file_read.FileName, False)
             k = 0
-            ' Column 0 is set to 1 while reading, which marks the slot as taken. Columns 1 and 2
-            ' hold the lowest and highest wavelength that check_minmax_wavelenth uses.
+            ' Column 0 stays 0 while reading, so a refused file leaves the slot free; the Select Case
+            ' below marks it as taken. Columns 1 and 2 hold the lowest and highest wavelength that
+            ' check_minmax_wavelenth uses.
             Do
                 temp_string = file_stream.ReadLine
                 If k = 0 Then
                     temp_name = temp_string
-                    Filter_array(Filter_counter, k) = 1
+                    Filter_array(Filter_counter, k) = 0
                 Else
                     Filter_array(Filter_counter, k) = double_parser(temp_string)
                 End If
