@@ -32,7 +32,7 @@ static char queue[QUEUE_SIZE];
 static int queued;
 static int gain = 4, bandwidth = 1, inverting, autonulled;
 static double dark_measured;
-static int wavelength = 500, wavelength_digits = -1;
+static int wavelength = 500, wavelength_digits = -1, entering;
 static long samples;
 
 static double setting(const char *name, double fallback)
@@ -106,19 +106,21 @@ static void command(const char *text)
 {
     char reply[64];
 
+    /* the four digits after "L" are the wavelength; other commands may come between them */
     if (wavelength_digits >= 0 && strlen(text) == 1 && text[0] >= '0' && text[0] <= '9') {
-        wavelength = (wavelength_digits == 0 ? 0 : wavelength) * 10 + (text[0] - '0');
+        entering = entering * 10 + (text[0] - '0');
         if (++wavelength_digits == 4) {
+            wavelength = entering;
             wavelength_digits = -1;
             snprintf(reply, sizeof reply, "KOK%.4f", correction(wavelength));
             answer(reply);
         }
         return;
     }
-    wavelength_digits = -1;
 
     if (strcmp(text, "L") == 0) {
         wavelength_digits = 0;
+        entering = 0;
     } else if (strcmp(text, "$E") == 0) {
         measure();
     } else if (strcmp(text, "$U") == 0) {

@@ -56,7 +56,7 @@ Public Class Desktop
                      End Try
                      done.Set()
                  End Sub)
-        done.Wait()
+        If Not done.Wait(TimeSpan.FromMinutes(2)) Then Throw New TimeoutException("the window does not answer")
         If failure IsNot Nothing Then failure.Throw()
     End Sub
 
@@ -123,6 +123,13 @@ Public Class Desktop
         Assert.True(WaitFor(Function() Not break))
     End Sub
 
+    ''' <summary>The image on the clipboard: Mono keeps it in its X11 layer and gives no image back through Clipboard.</summary>
+    Friend Shared Function ClipboardImage() As Image
+        Dim x11 = GetType(Form).Assembly.GetType("System.Windows.Forms.XplatUIX11")
+        Dim clip = x11.GetField("Clipboard", BindingFlags.Static Or BindingFlags.NonPublic).GetValue(Nothing)
+        Return clip.GetType().GetField("image_source", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(clip)
+    End Function
+
     Friend Shared Sub Raise(box As Control, handler As String, e As EventArgs)
         GetType(Control).GetMethod(handler, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(box, {e})
     End Sub
@@ -147,8 +154,13 @@ Public Class Desktop
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        If window IsNot Nothing Then OnScreen(Sub() Main.Close())
-        Thread.Sleep(1500)
+        Try
+            If window IsNot Nothing Then OnScreen(Sub() Main.Close())
+        Finally
+            MOD_Communication.termination = True
+            MOD_Timer.termination = True
+            Thread.Sleep(1500)
+        End Try
     End Sub
 End Class
 
@@ -179,7 +191,7 @@ Friend Class Answers
     End Sub
 
     Private Sub Answer(sender As Object, e As EventArgs)
-        For Each open In Application.OpenForms.Cast(Of Form).Where(Function(f) f.Modal).ToList()
+        For Each open In Application.OpenForms.Cast(Of Form).Where(Function(f) f.Modal OrElse TypeOf f Is PrintPreviewDialog).ToList()
             Dim kind = open.GetType()
             Windows.Add(kind.Name)
             If kind.Name = "MessageBoxForm" Then
