@@ -120,6 +120,7 @@ Public Class Desktop
     Friend Shared Sub Wavelength(nm As String)
         Type(Main.ToolStripTextBox1.TextBox, nm)
         Raise(Main.ToolStripTextBox1.TextBox, "OnKeyPress", New KeyPressEventArgs(ChrW(13)))
+        Pause(0.3)
         Assert.True(WaitFor(Function() Not break))
     End Sub
 
