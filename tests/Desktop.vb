@@ -62,6 +62,8 @@ Public Class Desktop
 
     Private Shared Sub Pump()
         Dim steps As Action = Nothing
+        Thread.CurrentThread.CurrentCulture = Globalization.CultureInfo.GetCultureInfo("en-US")
+        Thread.CurrentThread.CurrentUICulture = Thread.CurrentThread.CurrentCulture
         Do
             If work.TryTake(steps, 5) Then
                 steps()
