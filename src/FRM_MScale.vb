@@ -1,11 +1,11 @@
 Public Class FRM_MScale
 
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Btn_OK.Click
-        ' Comparing with "" is true for any non-empty text. With either box empty the scale is
-        ' left unchanged, but the dialog still closes.
-        If Txt_MScale_Max.Text > "" And Txt_MScale_Min.Text > "" Then
-            Dim max_value As Double = Convert.ToDouble(Txt_MScale_Max.Text)
-            Dim min_value As Double = Convert.ToDouble(Txt_MScale_Min.Text)
+        ' With either box empty or holding no number, such as a lone dot, the scale is left
+        ' unchanged, but the dialog still closes. The typed dot is the decimal mark in any culture.
+        If IsNumeric(Txt_MScale_Max.Text) And IsNumeric(Txt_MScale_Min.Text) Then
+            Dim max_value As Double = FRM_Main.double_parser(Txt_MScale_Max.Text)
+            Dim min_value As Double = FRM_Main.double_parser(Txt_MScale_Min.Text)
             ' Equal bounds are ignored and reversed bounds are swapped, so Min ends below Max.
             If max_value <> min_value Then
                 If min_value > max_value Then

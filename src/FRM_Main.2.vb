@@ -671,7 +671,8 @@ Partial Public Class FRM_Main
 
         Send_Device("$I")
 
-        ' Only the first save asks for a path. Later saves overwrite the same file without asking.
+        ' Only the first save asks for a path and type. Later saves overwrite the same file in the
+        ' same format without asking.
         If File_Path = "" Then
 
             MySaveFile.Filter = "TZA files (*.TZA)|*.TZA|All files (*.*)|*.*|CSV files (*.CSV)|*.CSV"
@@ -682,6 +683,7 @@ Partial Public Class FRM_Main
             If MySaveFile.ShowDialog() = DialogResult.OK Then
 
                 File_Path = MySaveFile.FileName
+                File_FilterIndex = MySaveFile.FilterIndex
 
             Else
 
@@ -689,6 +691,7 @@ Partial Public Class FRM_Main
             End If
         Else
             MySaveFile.FileName = File_Path
+            MySaveFile.FilterIndex = File_FilterIndex
 
         End If
 

@@ -28,6 +28,7 @@ Partial Public Class FRM_Main
         Dim ss As String
         Dim value_string As String
         Dim test_int As Integer
+        Dim file_stream As StreamReader
 
 
         ' Curve 0 is the curve that Graph_clear empties and the acquisition draws into, so loading
@@ -47,7 +48,7 @@ Partial Public Class FRM_Main
 
         If file_read.ShowDialog() = DialogResult.OK Then
 
-            Dim file_stream As New StreamReader(file_read.FileName, False)
+            file_stream = New StreamReader(file_read.FileName, False)
 
 
             If Not (file_stream Is Nothing) And Not (points Is Nothing) Then
@@ -78,11 +79,10 @@ Partial Public Class FRM_Main
                         ' counts fields in file order.
                         points.Add(k, double_parser(Microsoft.VisualBasic.Left(ss, test_int - 1)))
 
-                        ' Drops the field just read and its ';'. For "1,5;2,0;" test_int is 4 and
-                        ' the remaining text is the last 4 characters, "2,0;".
-                        ss = Microsoft.VisualBasic.Right(ss, Len(ss) - test_int)
-
                     End If
+                    ' Drops the field just read, or an empty one, and its ';'. For "1,5;2,0;"
+                    ' test_int is 4 and the remaining text is the last 4 characters, "2,0;".
+                    ss = Microsoft.VisualBasic.Right(ss, Len(ss) - test_int)
 
                 Next
 
@@ -134,7 +134,7 @@ Partial Public Class FRM_Main
                             zg1.GraphPane.YAxis.Title.Text = Microsoft.VisualBasic.Left(zg1.GraphPane.YAxis.Title.Text, Len(zg1.GraphPane.YAxis.Title.Text) - 2) & "kW"
                     End Select
                 Else
-                    zg1.GraphPane.YAxis.Title.Text = Microsoft.VisualBasic.Left(zg1.GraphPane.YAxis.Title.Text, Len(zg1.GraphPane.YAxis.Title.Text) - 2) & "dBm"
+                    zg1.GraphPane.YAxis.Title.Text = "dBm"
                 End If
                 zg1.Invalidate()
             End If
@@ -142,7 +142,8 @@ Partial Public Class FRM_Main
         ' Keeps the normal path out of the error message below.
         Exit Sub
 
-99:     ERROR_Messages(language, 2)
+99:     If Not (file_stream Is Nothing) Then file_stream.Close()
+        ERROR_Messages(language, 2)
 
     End Sub
 
@@ -160,6 +161,7 @@ Partial Public Class FRM_Main
         Dim temp_name As String
         Dim temp_string As String
         Dim k As Integer
+        Dim file_stream As StreamReader
 
         temp_name = ""
         temp_string = ""
@@ -184,7 +186,7 @@ Partial Public Class FRM_Main
                 GoTo 98
             End If
 
-            Dim file_stream As New StreamReader(file_read.FileName, False)
+            file_stream = New StreamReader(file_read.FileName, False)
             k = 0
             ' Column 0 stays 0 while reading, so a refused file leaves the slot free; the Select Case
             ' below marks it as taken. Columns 1 and 2 hold the lowest and highest wavelength that
@@ -266,7 +268,8 @@ Partial Public Class FRM_Main
         ' wavelength range.
         Exit Sub
 
-99:     ERROR_Messages(language, 2)
+99:     If Not (file_stream Is Nothing) Then file_stream.Close()
+        ERROR_Messages(language, 2)
         ' Keeps error 2 from falling through into the "no free slot" message.
         Exit Sub
 

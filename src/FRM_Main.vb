@@ -127,6 +127,7 @@ Partial Public Class FRM_Main
 
     Private Modus_scroll As Boolean
     Private File_Path As String
+    Private File_FilterIndex As Integer
     ''' <summary>
     ''' This initializer runs before the constructor calls InitializeComponent, so it captures the
     ''' form's default client width, not the width set in the designer. Moving the assignment into

@@ -209,7 +209,7 @@ err_handler:
     Private Sub txt_set_average_LostFocus(sender As Object, e As EventArgs) Handles txt_set_average.LostFocus
         If txt_set_average.Text = "" Then
             txt_set_average.Text = "2"
-        ElseIf CInt(txt_set_average.Text) <= 1 Then
+        ElseIf Not IsNumeric(txt_set_average.Text) OrElse CInt(txt_set_average.Text) <= 1 Then
             txt_set_average.Text = "2"
         End If
     End Sub
@@ -218,7 +218,7 @@ err_handler:
     Private Sub txt_set_zero_LostFocus(sender As Object, e As EventArgs) Handles txt_set_zero.LostFocus
         If txt_set_zero.Text = "" Then
             txt_set_zero.Text = "2"
-        ElseIf CInt(txt_set_zero.Text) <= 1 Then
+        ElseIf Not IsNumeric(txt_set_zero.Text) OrElse CInt(txt_set_zero.Text) <= 1 Then
             txt_set_zero.Text = "2"
         End If
     End Sub

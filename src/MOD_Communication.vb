@@ -131,6 +131,7 @@ Module MOD_Communication
                             Status = 1
                             LED = 1
                             CloseDevice()
+                            FT_Status = FT_IO_ERROR
 
                         End If
                     End If
@@ -142,6 +143,7 @@ Module MOD_Communication
                             Status = 2
                             LED = 1
                             CloseDevice()
+                            FT_Status = FT_IO_ERROR
                         End If
 
                     End If
@@ -151,6 +153,7 @@ Module MOD_Communication
                             Status = 3
                             LED = 1
                             CloseDevice()
+                            FT_Status = FT_IO_ERROR
                         End If
 
                     End If
@@ -161,6 +164,7 @@ Module MOD_Communication
                             Status = 4
                             LED = 1
                             CloseDevice()
+                            FT_Status = FT_IO_ERROR
                         End If
 
                     End If
@@ -171,6 +175,7 @@ Module MOD_Communication
                             Status = 5
                             LED = 1
                             CloseDevice()
+                            FT_Status = FT_IO_ERROR
                         End If
                     End If
 
@@ -339,7 +344,7 @@ Device_Close:
 
                     string_to_receive = Space(1)
                     FT_Status = FT_Read_String(FT_Handle, string_to_receive, 1, lngBytesReturned)
-                    If ftkgs = FT_OK Then
+                    If FT_Status = FT_OK Then
                         ' Trim strips only spaces, so the LF and CR sent by the meter stay in the
                         ' frame. The loop stops on the CR, which is why every reply handler
                         ' matches text ending in Chr(10) & Chr(13). A read that returns no byte
@@ -636,7 +641,7 @@ Device_Close:
             digits_display = Math.Floor(digits) + 1 '  Perfect cut of the digits
             If FRM_Main.Units = 0 Then      ' nW Einheit
                 Select Case digits_display '   Skaliren auf Nachkommastelle abh. vom digits wert 
-                    Case 0, 1, 2, 3
+                    Case Is <= 3
                         value_short = value
                         prefix_short = "nW"
                     Case 4, 5, 6

@@ -56,6 +56,9 @@ Public Class FileTests
                      Dim csv = Path.Combine(Folder, "saved.CSV")
                      Assert.Contains("DialogForm", SaveAs(csv, 3))
                      Assert.Equal({"Unit: nW", "0;4", "1;5"}, File.ReadAllLines(csv).Skip(3))
+                     Open(Measurement("three.TZA", "6;7;8;"))
+                     Main.SpeichernToolStripMenuItem.PerformClick()
+                     Assert.Equal({"Unit: nW", "0;6", "1;7", "2;8"}, File.ReadAllLines(csv).Skip(3))
                  End Sub)
     End Sub
 

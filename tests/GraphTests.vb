@@ -39,6 +39,28 @@ Public Class GraphTests
                      scale.Btn_OK.PerformClick()
                      Assert.True(Main.Enabled)
                      Assert.Equal({2000.0, 5000.0}, {Main.zg1.GraphPane.YAxis.Scale.Min, Main.zg1.GraphPane.YAxis.Scale.Max})
+                     ' A lone dot is no number and leaves the scale; under a decimal comma the typed dot still marks the
+                     ' decimals, and typing into the unit box keeps the chosen unit.
+                     Choose(9)
+                     scale = Application.OpenForms.OfType(Of FRM_MScale).Single()
+                     Type(scale.Txt_MScale_Max, ".")
+                     Type(scale.Txt_MScale_Min, "1")
+                     scale.Btn_OK.PerformClick()
+                     Assert.Equal({2000.0, 5000.0}, {Main.zg1.GraphPane.YAxis.Scale.Min, Main.zg1.GraphPane.YAxis.Scale.Max})
+                     Threading.Thread.CurrentThread.CurrentCulture = Globalization.CultureInfo.GetCultureInfo("de-DE")
+                     Try
+                         Choose(9)
+                         scale = Application.OpenForms.OfType(Of FRM_MScale).Single()
+                         Type(scale.Txt_MScale_Max, "2.5")
+                         Type(scale.Txt_MScale_Min, "1")
+                         scale.Combo_MScale.SelectedIndex = 1
+                         Type(scale.Combo_MScale, "x")
+                         Assert.Equal("µW", scale.Combo_MScale.Text)
+                         scale.Btn_OK.PerformClick()
+                     Finally
+                         Threading.Thread.CurrentThread.CurrentCulture = Globalization.CultureInfo.GetCultureInfo("en-US")
+                     End Try
+                     Assert.Equal({1000.0, 2500.0}, {Main.zg1.GraphPane.YAxis.Scale.Min, Main.zg1.GraphPane.YAxis.Scale.Max})
                      menu = GraphMenu()
                      Assert.Equal({5, 9}, Enumerable.Range(0, 11).Where(Function(i) CType(menu.Items(i), ToolStripMenuItem).Checked))
                      menu.Close()

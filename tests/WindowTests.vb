@@ -13,7 +13,7 @@ Public Class WindowTests
                      Assert.Equal(Main.repeat_xwidth.ToString(), p.Txt_repeat_xwidth.Text)
                      Assert.True(p.Pref_Radio_unit_W.Checked)
                      For Each entry In {(p.txt_set_timedelay, "10", "30"), (p.txt_set_displaydelay, "x", "100"), (p.Txt_repeat_xwidth, "5", "10"),
-                                        (p.txt_set_average, "1", "2"), (p.txt_set_zero, "", "2")}
+                                        (p.txt_set_average, "1", "2"), (p.txt_set_zero, "", "2"), (p.txt_set_average, ".", "2"), (p.txt_set_zero, "..", "2")}
                          entry.Item1.Text = entry.Item2
                          Raise(entry.Item1, "OnLostFocus", EventArgs.Empty)
                          Assert.Equal(entry.Item3, entry.Item1.Text)
