@@ -131,7 +131,6 @@ Module MOD_Communication
                             Status = 1
                             LED = 1
                             CloseDevice()
-                            FT_Status = FT_IO_ERROR
 
                         End If
                     End If
@@ -143,7 +142,6 @@ Module MOD_Communication
                             Status = 2
                             LED = 1
                             CloseDevice()
-                            FT_Status = FT_IO_ERROR
                         End If
 
                     End If
@@ -153,7 +151,6 @@ Module MOD_Communication
                             Status = 3
                             LED = 1
                             CloseDevice()
-                            FT_Status = FT_IO_ERROR
                         End If
 
                     End If
@@ -164,7 +161,6 @@ Module MOD_Communication
                             Status = 4
                             LED = 1
                             CloseDevice()
-                            FT_Status = FT_IO_ERROR
                         End If
 
                     End If
@@ -175,7 +171,6 @@ Module MOD_Communication
                             Status = 5
                             LED = 1
                             CloseDevice()
-                            FT_Status = FT_IO_ERROR
                         End If
                     End If
 
@@ -235,8 +230,8 @@ Device_Close:
     Sub CloseDevice()
         Dim LED As Integer
         Dim Status As Integer
-        ' "$T" is sent before the handle is closed. ERR_Status is set so OpenDevice reconnects;
-        ' both outcomes report LED 1.
+        ' "$T" is sent before the handle is closed. ERR_Status is set so OpenDevice reconnects,
+        ' and FT_Status so its remaining setup steps are skipped; both outcomes report LED 1.
         Send_Device("$T")
         If FT_Close(FT_Handle) <> FT_OK Then
             Status = 8
@@ -248,6 +243,7 @@ Device_Close:
         End If
 
         ERR_Status = True
+        FT_Status = FT_IO_ERROR
         Status_return(LED, Status)
 
 
