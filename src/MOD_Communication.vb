@@ -253,7 +253,6 @@ Device_Close:
 
     Sub Send_Device(ByVal string_to_send As String)
         On Error Resume Next
-        Dim ftkgs As Integer                 ' FTDI Status
         Dim bytes_written As Integer         ' geschriebene Bytes beim String Write
         If FT_Write_String(FT_Handle, string_to_send, Len(string_to_send), bytes_written) <> FT_OK Then
             Dim Status As Integer = 8
@@ -288,7 +287,6 @@ Device_Close:
         Dim threshold_crossed As Integer
         Dim buffer_string As String
         Dim lngBytesReturned As Integer
-        Dim ftkgs As Integer
         Dim err_bit As Boolean
         Dim Stop_bit As Boolean
 
