@@ -27,7 +27,7 @@ Public Class FRM_MScale
 
     Private Sub Txt_MScale_Min_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles Txt_MScale_Min.KeyPress
         ' verify the input characters
-        If (Asc(e.KeyChar) <> 8) AndAlso (Asc(e.KeyChar) <> 46) AndAlso _
+        If (e.KeyChar <> ControlChars.Back) AndAlso (e.KeyChar <> "."c) AndAlso _
         ((Not (IsNumeric(e.KeyChar))) Or (Len(Txt_MScale_Min.Text) > 5)) Then
             e.Handled = True
         End If
@@ -52,12 +52,12 @@ Public Class FRM_MScale
     End Sub
 
     Private Sub Txt_MScale_Max_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles Txt_MScale_Max.KeyPress
-        If Asc(e.KeyChar) = 13 Then
+        If e.KeyChar = ControlChars.Cr Then
             Button1_Click(Me, Nothing)
         End If
 
         ' verify the input characters
-        If (Asc(e.KeyChar) <> 8) AndAlso (Asc(e.KeyChar) <> 46) AndAlso _
+        If (e.KeyChar <> ControlChars.Back) AndAlso (e.KeyChar <> "."c) AndAlso _
         ((Not (IsNumeric(e.KeyChar))) Or (Len(Txt_MScale_Max.Text) > 5)) Then
             e.Handled = True
         End If

@@ -218,13 +218,13 @@ Partial Public Class FRM_Main
 
     Private Sub ToolStripTextBox1_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles ToolStripTextBox1.KeyPress
         '	Input must be number, Enter applies the value
-        If Not Asc(e.KeyChar) = 8 Then
-            ' Enter (13) applies the value at once by running the Leave checks. It is then
+        If Not e.KeyChar = ControlChars.Back Then
+            ' Enter applies the value at once by running the Leave checks. It is then
             ' swallowed below like any other non-digit key.
-            If Asc(e.KeyChar) = 13 Then
+            If e.KeyChar = ControlChars.Cr Then
                 ToolStripTextBox1_Leave(Me, Nothing)
             End If
-            ' Keys other than Backspace (8) reach the box only if IsNumeric accepts them, which
+            ' Keys other than Backspace reach the box only if IsNumeric accepts them, which
             ' keeps letters out.
             If Not IsNumeric(e.KeyChar) Then
                 e.Handled = True
@@ -290,7 +290,7 @@ Partial Public Class FRM_Main
 
     Private Sub ToolStripTextBox2_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles ToolStripTextBox2.KeyPress
         'Input must be number
-        If Not Asc(e.KeyChar) = 8 Then
+        If Not e.KeyChar = ControlChars.Back Then
             If Not IsNumeric(e.KeyChar) Then
                 e.Handled = True
             End If

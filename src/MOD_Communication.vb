@@ -341,7 +341,7 @@ Device_Close:
                     If FT_Status = FT_OK Then
                         ' Trim strips only spaces, so the LF and CR sent by the meter stay in the
                         ' frame. The loop stops on the CR, which is why every reply handler
-                        ' matches text ending in Chr(10) & Chr(13). A read that returns no byte
+                        ' matches text ending in vbLf & vbCr. A read that returns no byte
                         ' within the 1000 ms read timeout, or a byte of 255, also ends the frame.
                         If lngBytesReturned > 0 And Asc(string_to_receive) < 255 Then
                             string_to_view = string_to_view & Trim(string_to_receive)
@@ -351,7 +351,7 @@ Device_Close:
                     Else
                         err_bit = True
                     End If
-                Loop Until Asc(string_to_receive) = &HD Or Stop_bit Or err_bit
+                Loop Until string_to_receive = vbCr Or Stop_bit Or err_bit
 
                 mainform.Invoke(New FRM_Main.setcallback_measure(AddressOf mainform.updatemeasure), string_to_view)
 
@@ -370,7 +370,7 @@ Device_Close:
             ' Replies with or without OK are handled alike. The label keeps its text up to and
             ' including the first space and appends the multiplier; gains 1 to 6 are x 1 to x
             ' 100.000 in steps of ten.
-            Case "V1" & Chr(10) & Chr(13), "V1OK" & Chr(10) & Chr(13)
+            Case "V1" & vbLf & vbCr, "V1OK" & vbLf & vbCr
                 FRM_Main.Level1ToolStripMenuItem.Checked = True
                 FRM_Main.Level2ToolStripMenuItem.Checked = False
                 FRM_Main.Level3ToolStripMenuItem.Checked = False
@@ -379,7 +379,7 @@ Device_Close:
                 FRM_Main.Level6ToolStripMenuItem.Checked = False
                 FRM_Main.ToolStripStatusLabel2.Text = Left(FRM_Main.ToolStripStatusLabel2.Text, FRM_Main.ToolStripStatusLabel2.Text.IndexOf(" ") + 1) & " x 1"
                 FRM_Main.gain = 1
-            Case "V2" & Chr(10) & Chr(13), "V2OK" & Chr(10) & Chr(13)
+            Case "V2" & vbLf & vbCr, "V2OK" & vbLf & vbCr
                 FRM_Main.Level1ToolStripMenuItem.Checked = False
                 FRM_Main.Level2ToolStripMenuItem.Checked = True
                 FRM_Main.Level3ToolStripMenuItem.Checked = False
@@ -388,7 +388,7 @@ Device_Close:
                 FRM_Main.Level6ToolStripMenuItem.Checked = False
                 FRM_Main.ToolStripStatusLabel2.Text = Left(FRM_Main.ToolStripStatusLabel2.Text, FRM_Main.ToolStripStatusLabel2.Text.IndexOf(" ") + 1) & " x 10"
                 FRM_Main.gain = 2
-            Case "V3" & Chr(10) & Chr(13), "V3OK" & Chr(10) & Chr(13)
+            Case "V3" & vbLf & vbCr, "V3OK" & vbLf & vbCr
                 FRM_Main.Level1ToolStripMenuItem.Checked = False
                 FRM_Main.Level2ToolStripMenuItem.Checked = False
                 FRM_Main.Level3ToolStripMenuItem.Checked = True
@@ -397,7 +397,7 @@ Device_Close:
                 FRM_Main.Level6ToolStripMenuItem.Checked = False
                 FRM_Main.ToolStripStatusLabel2.Text = Left(FRM_Main.ToolStripStatusLabel2.Text, FRM_Main.ToolStripStatusLabel2.Text.IndexOf(" ") + 1) & " x 100"
                 FRM_Main.gain = 3
-            Case "V4" & Chr(10) & Chr(13), "V4OK" & Chr(10) & Chr(13)
+            Case "V4" & vbLf & vbCr, "V4OK" & vbLf & vbCr
                 FRM_Main.Level1ToolStripMenuItem.Checked = False
                 FRM_Main.Level2ToolStripMenuItem.Checked = False
                 FRM_Main.Level3ToolStripMenuItem.Checked = False
@@ -406,7 +406,7 @@ Device_Close:
                 FRM_Main.Level6ToolStripMenuItem.Checked = False
                 FRM_Main.ToolStripStatusLabel2.Text = Left(FRM_Main.ToolStripStatusLabel2.Text, FRM_Main.ToolStripStatusLabel2.Text.IndexOf(" ") + 1) & " x 1000"
                 FRM_Main.gain = 4
-            Case "V5" & Chr(10) & Chr(13), "V5OK" & Chr(10) & Chr(13)
+            Case "V5" & vbLf & vbCr, "V5OK" & vbLf & vbCr
                 FRM_Main.Level1ToolStripMenuItem.Checked = False
                 FRM_Main.Level2ToolStripMenuItem.Checked = False
                 FRM_Main.Level3ToolStripMenuItem.Checked = False
@@ -415,7 +415,7 @@ Device_Close:
                 FRM_Main.Level6ToolStripMenuItem.Checked = False
                 FRM_Main.ToolStripStatusLabel2.Text = Left(FRM_Main.ToolStripStatusLabel2.Text, FRM_Main.ToolStripStatusLabel2.Text.IndexOf(" ") + 1) & " x 10.000"
                 FRM_Main.gain = 5
-            Case "V6" & Chr(10) & Chr(13), "V6OK" & Chr(10) & Chr(13)
+            Case "V6" & vbLf & vbCr, "V6OK" & vbLf & vbCr
                 FRM_Main.Level1ToolStripMenuItem.Checked = False
                 FRM_Main.Level2ToolStripMenuItem.Checked = False
                 FRM_Main.Level3ToolStripMenuItem.Checked = False
@@ -712,28 +712,28 @@ Device_Close:
         Select Case Bandwith
 
             ' B1 to B4 select 10 kHz, 1 kHz, 100 Hz and 10 Hz.
-            Case "B1" & Chr(10) & Chr(13), "B1OK" & Chr(10) & Chr(13)
+            Case "B1" & vbLf & vbCr, "B1OK" & vbLf & vbCr
                 FRM_Main.KHzToolStripMenuItem.Checked = True
                 FRM_Main.KHzToolStripMenuItem1.Checked = False
                 FRM_Main.HzToolStripMenuItem.Checked = False
                 FRM_Main.HzToolStripMenuItem1.Checked = False
                 FRM_Main.Bandwidth = 1
                 FRM_Main.ToolStripStatusLabel3.Text = Left(FRM_Main.ToolStripStatusLabel3.Text, FRM_Main.ToolStripStatusLabel3.Text.IndexOf(" ") + 1) & "10KHz"
-            Case "B2" & Chr(10) & Chr(13), "B2OK" & Chr(10) & Chr(13)
+            Case "B2" & vbLf & vbCr, "B2OK" & vbLf & vbCr
                 FRM_Main.KHzToolStripMenuItem.Checked = False
                 FRM_Main.KHzToolStripMenuItem1.Checked = True
                 FRM_Main.HzToolStripMenuItem.Checked = False
                 FRM_Main.HzToolStripMenuItem1.Checked = False
                 FRM_Main.Bandwidth = 2
                 FRM_Main.ToolStripStatusLabel3.Text = Left(FRM_Main.ToolStripStatusLabel3.Text, FRM_Main.ToolStripStatusLabel3.Text.IndexOf(" ") + 1) & "1KHz"
-            Case "B3" & Chr(10) & Chr(13), "B3OK" & Chr(10) & Chr(13)
+            Case "B3" & vbLf & vbCr, "B3OK" & vbLf & vbCr
                 FRM_Main.KHzToolStripMenuItem.Checked = False
                 FRM_Main.KHzToolStripMenuItem1.Checked = False
                 FRM_Main.HzToolStripMenuItem.Checked = True
                 FRM_Main.HzToolStripMenuItem1.Checked = False
                 FRM_Main.Bandwidth = 3
                 FRM_Main.ToolStripStatusLabel3.Text = Left(FRM_Main.ToolStripStatusLabel3.Text, FRM_Main.ToolStripStatusLabel3.Text.IndexOf(" ") + 1) & "100Hz"
-            Case "B4" & Chr(10) & Chr(13), "B4OK" & Chr(10) & Chr(13)
+            Case "B4" & vbLf & vbCr, "B4OK" & vbLf & vbCr
                 FRM_Main.KHzToolStripMenuItem.Checked = False
                 FRM_Main.KHzToolStripMenuItem1.Checked = False
                 FRM_Main.HzToolStripMenuItem.Checked = False
@@ -749,12 +749,12 @@ Device_Close:
     '===============================================================================================================
 
     Sub Return_Autozero(ByVal Status As String)
-        If Status = "AOK" & Chr(10) & Chr(13) Then
+        If Status = "AOK" & vbLf & vbCr Then
             FRM_Main.AutonullToolStripMenuItem.Checked = True
             FRM_Main.AutonullResetToolStripMenuItem.Checked = False
         End If
         ' A reset re-enables all six gain levels and raises the autogain limit to 6.
-        If Status = "ROK" & Chr(10) & Chr(13) Then
+        If Status = "ROK" & vbLf & vbCr Then
             FRM_Main.AutonullToolStripMenuItem.Checked = False
             FRM_Main.AutonullResetToolStripMenuItem.Checked = True
 
@@ -770,11 +770,11 @@ Device_Close:
 
     Sub Return_Invert(ByVal Status As String)
         ' Both the confirmations and the F0/F1 answers set the inversion menu.
-        If Status = "NOK" & Chr(10) & Chr(13) Or Status = "F0" & Chr(10) & Chr(13) Then
+        If Status = "NOK" & vbLf & vbCr Or Status = "F0" & vbLf & vbCr Then
             FRM_Main.NoninvertingToolStripMenuItem.Checked = True
             FRM_Main.InvertingToolStripMenuItem.Checked = False
         End If
-        If Status = "COK" & Chr(10) & Chr(13) Or Status = "F1" & Chr(10) & Chr(13) Then
+        If Status = "COK" & vbLf & vbCr Or Status = "F1" & vbLf & vbCr Then
             FRM_Main.InvertingToolStripMenuItem.Checked = True
             FRM_Main.NoninvertingToolStripMenuItem.Checked = False
         End If

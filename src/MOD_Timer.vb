@@ -35,7 +35,7 @@ Module MOD_Timer
             If timer_active = True Then
                 ctime = Interval                                ' Measure the time of current data block
                 smp_time = Interval                             ' Saves the interval to detect a change while waiting
-                If ctime < FRM_Main.min_sampling_rate Then ctime = 30
+                If ctime < FRM_Main.min_sampling_rate Then ctime = FRM_Main.min_sampling_rate
                 ' Converts milliseconds to counter ticks, e.g. 100 ms at 10,000,000 ticks per
                 ' second gives 1,000,000 ticks.
                 s_time = ctime * Ticks / 1000
