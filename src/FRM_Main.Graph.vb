@@ -215,8 +215,8 @@ Partial Public Class FRM_Main
 
                     ' Scroll mode shows a window of the last repeat_xwidth samples. For example,
                     ' width 100 and x 250 show 150 to 250.
-                    zg1.GraphPane.XAxis.Scale.Min = CInt(x) - repeat_xwidth
-                    zg1.GraphPane.XAxis.Scale.Max = CInt(x)
+                    zg1.GraphPane.XAxis.Scale.Min = x - repeat_xwidth
+                    zg1.GraphPane.XAxis.Scale.Max = x
 
                 End If
 
@@ -300,10 +300,8 @@ Partial Public Class FRM_Main
 
     Private Sub SetSize_Graph()
         ' The graph keeps 10 px side margins and starts below the tool strip area.
-        Dim loc As New Point(10, 52)
-        zg1.Location = loc
-        Dim graphSize As New Size(ClientRectangle.Width - 20, ClientRectangle.Height - ToolStrip1.Height - 60)
-        zg1.Size = graphSize
+        zg1.Location = New Point(10, 52)
+        zg1.Size = New Size(ClientRectangle.Width - 20, ClientRectangle.Height - ToolStrip1.Height - 60)
     End Sub
 
 
@@ -657,13 +655,12 @@ Partial Public Class FRM_Main
         On Error GoTo err2
 
         Dim MySaveFile As New SaveFileDialog
-        Dim w As LineItem = DirectCast(zg1.GraphPane.CurveList.Item(0), LineItem)
         Dim myCurve As LineItem = DirectCast(zg1.GraphPane.CurveList.Item(0), LineItem)
         Dim writer As System.IO.StreamWriter
         Dim ModuleList As IPointList
         Dim i As Integer
 
-        If w Is Nothing Then
+        If myCurve Is Nothing Then
             Exit Sub
         End If
 

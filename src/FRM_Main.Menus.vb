@@ -20,13 +20,11 @@ Partial Public Class FRM_Main
         On Error GoTo 99
 
         Dim file_read As New OpenFileDialog
-        Dim pointslist As LineItem
         Dim curve As CurveItem
         Dim kk As Integer
         Dim k As Integer
         Dim points As IPointListEdit
         Dim ss As String
-        Dim value_string As String
         Dim test_int As Integer
         Dim file_stream As StreamReader
 
@@ -36,7 +34,6 @@ Partial Public Class FRM_Main
         curve = zg1.GraphPane.CurveList(0)
         If curve Is Nothing Then Return
 
-        pointslist = curve
         ' Get the PointPairList
         points = curve.Points
         If points Is Nothing Then Return
@@ -72,8 +69,6 @@ Partial Public Class FRM_Main
                     ' A field is only taken when at least one character stands before its ';'.
                     ' Text after the last ';' is never plotted.
                     If test_int > 1 Then
-
-                        value_string = Microsoft.VisualBasic.Left(ss, test_int - 1)
 
                         ' The x value is the loop counter k, not a value from the file, so x
                         ' counts fields in file order.
@@ -285,12 +280,9 @@ Partial Public Class FRM_Main
     ''' it cannot parse, and that error reaches the caller's handler.
     ''' </summary>
     Function double_parser(ByVal input_string As String) As Double
-        Dim output As Double
-
         input_string = input_string.Replace(",", Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator)
         input_string = input_string.Replace(".", Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator)
-        output = CDbl(input_string)
-        Return output
+        Return CDbl(input_string)
     End Function
 
     ''' <summary>

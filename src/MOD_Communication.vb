@@ -544,7 +544,7 @@ Device_Close:
 
         ' Divides by the wavelength correction and the filter transmission. For a reading of 100
         ' with a correction of 0.5 and a transmission of 0.8, the result is 250.
-        value = (value * 1.0) / ((Correction_factor) * (filter_calc))
+        value = value / (Correction_factor * filter_calc)
 
         If prefix = "nW" Or prefix = "nA" Then value = value
 
