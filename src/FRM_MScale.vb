@@ -1,6 +1,6 @@
 Public Class FRM_MScale
 
-    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Btn_OK.Click
+    Private Sub Btn_OK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Btn_OK.Click
         ' With either box empty or holding no number, such as a lone dot, the scale is left
         ' unchanged, but the dialog still closes. The typed dot is the decimal mark in any culture.
         If IsNumeric(Txt_MScale_Max.Text) And IsNumeric(Txt_MScale_Min.Text) Then
@@ -53,7 +53,7 @@ Public Class FRM_MScale
 
     Private Sub Txt_MScale_Max_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles Txt_MScale_Max.KeyPress
         If e.KeyChar = ControlChars.Cr Then
-            Button1_Click(Me, Nothing)
+            Btn_OK_Click(Me, Nothing)
         End If
 
         ' verify the input characters

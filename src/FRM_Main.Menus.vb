@@ -25,7 +25,7 @@ Partial Public Class FRM_Main
         Dim k As Integer
         Dim points As IPointListEdit
         Dim ss As String
-        Dim test_int As Integer
+        Dim semicolon_position As Integer
         Dim file_stream As StreamReader
 
 
@@ -64,20 +64,20 @@ Partial Public Class FRM_Main
                 ' "1,5;2,0;" that is 2 separators, passes 0 to 2, and two points.
                 For k = 0 To StringCount(ss, ";", StringComparison.Ordinal)
 
-                    test_int = InStr(ss, ";")
+                    semicolon_position = InStr(ss, ";")
 
                     ' A field is only taken when at least one character stands before its ';'.
                     ' Text after the last ';' is never plotted.
-                    If test_int > 1 Then
+                    If semicolon_position > 1 Then
 
                         ' The x value is the loop counter k, not a value from the file, so x
                         ' counts fields in file order.
-                        points.Add(k, double_parser(Microsoft.VisualBasic.Left(ss, test_int - 1)))
+                        points.Add(k, double_parser(Microsoft.VisualBasic.Left(ss, semicolon_position - 1)))
 
                     End If
                     ' Drops the field just read, or an empty one, and its ';'. For "1,5;2,0;"
-                    ' test_int is 4 and the remaining text is the last 4 characters, "2,0;".
-                    ss = Microsoft.VisualBasic.Right(ss, Len(ss) - test_int)
+                    ' semicolon_position is 4 and the remaining text is the last 4 characters, "2,0;".
+                    ss = Microsoft.VisualBasic.Right(ss, Len(ss) - semicolon_position)
 
                 Next
 
@@ -611,7 +611,7 @@ Partial Public Class FRM_Main
 
     End Sub
 
-    Private Sub Stufe1ToolStripMenuItem_Click(ByVal sender As System.Object, _
+    Private Sub Level1ToolStripMenuItem_Click(ByVal sender As System.Object, _
                                         ByVal e As System.EventArgs) _
                                         Handles Level1ToolStripMenuItem.Click
 
@@ -622,7 +622,7 @@ Partial Public Class FRM_Main
 
     End Sub
 
-    Private Sub Stufe2ToolStripMenuItem_Click(ByVal sender As System.Object, _
+    Private Sub Level2ToolStripMenuItem_Click(ByVal sender As System.Object, _
                                         ByVal e As System.EventArgs) _
                                         Handles Level2ToolStripMenuItem.Click
 
@@ -632,7 +632,7 @@ Partial Public Class FRM_Main
     End Sub
 
 
-    Private Sub Stufe3ToolStripMenuItem_Click(ByVal sender As System.Object, _
+    Private Sub Level3ToolStripMenuItem_Click(ByVal sender As System.Object, _
                                         ByVal e As System.EventArgs) _
                                         Handles Level3ToolStripMenuItem.Click
 
@@ -642,7 +642,7 @@ Partial Public Class FRM_Main
     End Sub
 
 
-    Private Sub Stufe4ToolStripMenuItem_Click(ByVal sender As System.Object, _
+    Private Sub Level4ToolStripMenuItem_Click(ByVal sender As System.Object, _
                                         ByVal e As System.EventArgs) _
                                         Handles Level4ToolStripMenuItem.Click
 
@@ -653,7 +653,7 @@ Partial Public Class FRM_Main
     End Sub
 
 
-    Private Sub Stufe5ToolStripMenuItem_Click(ByVal sender As System.Object, _
+    Private Sub Level5ToolStripMenuItem_Click(ByVal sender As System.Object, _
                                         ByVal e As System.EventArgs) _
                                         Handles Level5ToolStripMenuItem.Click
 

@@ -4,7 +4,7 @@ Public Class FRM_Preferences
     '   Initial values for Combo box
     '   Reading of values from memory
     '=============================================================================================='
-    Private Sub FRM_Einstellungen_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub FRM_Preferences_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         '==================Initialize unit Name======================================================'
         MOD_Language.language_change(FRM_Main.language, "PREF")
         ' Indices 0, 1 and 2 must stay matched to DE, EN and CN in the Load and OK checks.
@@ -57,7 +57,7 @@ Public Class FRM_Preferences
     '=============================================================================================='
     '   Close form
     '=============================================================================================='
-    Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BTN_Set_Cancel.Click
+    Private Sub BTN_Set_Cancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BTN_Set_Cancel.Click
         Me.Close()
     End Sub
 
