@@ -5,10 +5,6 @@ Partial Public Class FRM_Main
     'Wird vom Windows Form-Designer benötigt.
     Private components As System.ComponentModel.IContainer
 
-    ''' <summary>
-    ''' Each WithEvents field acts as a property. Assigning a new control detaches the Handles
-    ''' handlers from the old one and attaches them to the new one.
-    ''' </summary>
     Friend WithEvents ToolStrip1 As System.Windows.Forms.ToolStrip
     Friend WithEvents ÖffnenToolStripButton As System.Windows.Forms.ToolStripButton
     Friend WithEvents SpeichernToolStripButton As System.Windows.Forms.ToolStripButton
@@ -66,19 +62,11 @@ Partial Public Class FRM_Main
     Friend WithEvents ToolStripLabel1 As System.Windows.Forms.ToolStripLabel
 
 
-    ''' <summary>
-    ''' VB bounds are upper indices, so this array holds 7 rows of 205 values each, indexed 0 to 6
-    ''' and 0 to 204.
-    ''' </summary>
     Public Filter_array(6, 204) As Double
 
 
     '--------- settings FILE ----------
     Public repeat_xwidth As Integer
-    ''' <summary>
-    ''' These fields keep their type defaults (0, False, or Nothing for language) until they are
-    ''' assigned. Only averaging_mode has an explicit start value.
-    ''' </summary>
     Public begin_zero As Boolean
     Public time_delay As Integer
     Public delay_display As Integer
@@ -98,31 +86,18 @@ Partial Public Class FRM_Main
     Public min_wavelength As Integer = 0      'plot range
     Public max_wavelength As Integer = 1600
 
-    ''' <summary>
-    ''' Both detector limits start at 0, unlike the plot range above, which starts at 0 to 1600.
-    ''' </summary>
     Public min_wavelength_Detector As Integer = 0      'detectable range of  the connected detector
     Public max_wavelength_Detector As Integer = 0
 
     Public Zero_samples As Integer
 
     Public AutoZero As Boolean = False
-    ''' <summary>
-    ''' The counter starts at 0 and AutoZeroValue starts at 0.0 until it is assigned.
-    ''' </summary>
     Public AutoZeroCounter As Integer = 0
-    ''' <summary>
-    ''' Declared without bounds, the array is Nothing until it is sized with ReDim, so indexing it
-    ''' earlier throws a NullReferenceException.
-    ''' </summary>
     Public AutoZeroArray() As Double
     Public AutoZeroValue As Double
     Public AutoZeroBlink As Boolean = False
 
     Public Units As Integer
-    ''' <summary>
-    ''' This equals the number of gain level menu items declared above, Level1 to Level6.
-    ''' </summary>
     Public LastAllowedGain As Integer = 6
 
     Private Modus_scroll As Boolean
@@ -146,31 +121,18 @@ Partial Public Class FRM_Main
     Public min_sampling_rate As Integer = 30
     Public min_graph_width As Integer = 10
     Public max_inputbuffer As Integer = 1000
-    ''' <summary>
-    ''' The alert value equals max_inputbuffer (1000), and the disarm value is half of it (500).
-    ''' </summary>
     Public threshold_inputbuffer_alert As Integer = 1000
     Public threshold_inputbuffer_disarm As Integer = 500
 
 
     Public default_wavelength As Integer = 500
     Public default_samplingrate_graph As Integer = 100
-    ''' <summary>
-    ''' Both default sampling rates are 100, above min_sampling_rate (30).
-    ''' </summary>
     Public default_samplingrate_LCD As Integer = 100
-    ''' <summary>
-    ''' The default graph width equals min_graph_width (10).
-    ''' </summary>
     Public default_graph_width As Integer = 10
 
     Public Autogain_up_threshold As Integer = 90
     Public Autogain_down_threshold As Integer = 8
 
-    ''' <summary>
-    ''' All WithEvents control fields stay Nothing until InitializeComponent runs, so any setup that
-    ''' touches controls must come after this call.
-    ''' </summary>
     Public Sub New()
         InitializeComponent()
     End Sub
@@ -178,13 +140,9 @@ Partial Public Class FRM_Main
     'Das Formular überschreibt den Löschvorgang, um die Komponentenliste zu bereinigen.
     <System.Diagnostics.DebuggerNonUserCode()> _
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)
-        ' components is only created when the designer adds non-visual components, so it can be
-        ' Nothing. When disposing is False the call comes from the finalizer, and managed objects
-        ' must not be touched then.
         If disposing AndAlso components IsNot Nothing Then
             components.Dispose()
         End If
-        ' This must run in both cases so the base form still releases its own resources.
         MyBase.Dispose(disposing)
     End Sub
 

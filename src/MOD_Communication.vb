@@ -87,10 +87,6 @@ Module MOD_Communication
     Public FT_Handle As Integer
     Private FT_RxQ_Bytes As Integer
     Private Const FT_In_Buffer_Size As Integer = &H100000
-    ''' <summary>
-    ''' VB arrays are declared by upper bound, so an index of &amp;HFFFFF gives &amp;H100000
-    ''' (1,048,576) bytes.
-    ''' </summary>
     Private Const FT_In_Buffer_Index As Integer = &HFFFFF          '  Buffer beginnt mit Index 0
     Public FT_In_Buffer(FT_In_Buffer_Index) As Byte
 
