@@ -112,7 +112,6 @@ Module MOD_Communication
             If ERR_Status Then
                 Do
                     ERR_Status = True
-                    Dim comm_status As Integer
                     ' Flag 2 opens by description. The loop retries every 100 ms and reports each
                     ' attempt through Status_return until the open succeeds or termination is set.
                     FT_Status = FT_OpenByDescription("OPM500", 2, FT_Handle)
@@ -122,8 +121,7 @@ Module MOD_Communication
                         Status = 0
                     End If
                     If FT_Status = FT_OK Then
-                        comm_status = FT_SetBaudRate(FT_Handle, 115200)
-                        If comm_status <> FT_OK Then
+                        If FT_SetBaudRate(FT_Handle, 115200) <> FT_OK Then
                             Status = 1
                             LED = 1
                             CloseDevice()
