@@ -116,8 +116,8 @@ Module MOD_Communication
                     ' attempt through Status_return until the open succeeds or termination is set.
                     FT_Status = FT_OpenByDescription("OPM500", 2, FT_Handle)
 
-                    If FT_Status <> FT_OK Then      ' Pr¸fen ob das Device Existiert 
-                        LED = 1                     ' LED1 = Rot 2 = Gr¸n
+                    If FT_Status <> FT_OK Then      ' Prüfen ob das Device Existiert 
+                        LED = 1                     ' LED1 = Rot 2 = Grün
                         Status = 0
                     End If
                     If FT_Status = FT_OK Then
@@ -479,7 +479,7 @@ Device_Close:
         If FRM_Main.ToolStripProgressBar1.Value > FRM_Main.Autogain_up_threshold Then FRM_Main.ToolStripProgressBar1.ForeColor = Color.Red     ' Pegel kontroliren
         ' Above the upper threshold with autogain on, the gain index steps down by one per
         ' reading, never below 1.
-        If FRM_Main.ToolStripProgressBar1.Value > FRM_Main.Autogain_up_threshold Then  ' wenn Grˆﬂer , Rote AAnzeige
+        If FRM_Main.ToolStripProgressBar1.Value > FRM_Main.Autogain_up_threshold Then  ' wenn Größer , Rote AAnzeige
             If FRM_Main.Autogain Then
                 If FRM_Main.gain > 1 Then Send_Device("V" & FRM_Main.gain - 1)
             End If
@@ -499,7 +499,7 @@ Device_Close:
         '---------------------------standart gain level adjust&black monster lamp
 
 
-        If FRM_Main.ToolStripTextBox1.Text <> "" Then       '   laut wellenl‰mge eingegeben filter transmission berechnen 
+        If FRM_Main.ToolStripTextBox1.Text <> "" Then       '   laut wellenlämge eingegeben filter transmission berechnen 
             ' Outside min_wavelength to max_wavelength, or with an empty box, no filter loss is
             ' applied.
             If CInt(FRM_Main.ToolStripTextBox1.Text) < FRM_Main.min_wavelength Or CInt(FRM_Main.ToolStripTextBox1.Text) > FRM_Main.max_wavelength Then
@@ -617,10 +617,10 @@ Device_Close:
 
         If FRM_Main.lbl_powerdisplay.Visible Then
             If value > 0 Then
-                digits = Math.Log10(value) '  ‹berpr¸fung wieviele Ziffer die Zahl hat  
+                digits = Math.Log10(value) '  Überprüfung wieviele Ziffer die Zahl hat  
 
             Else
-                digits = Math.Log10(value * -1) '  ‹berpr¸fung wieviele Ziffer die Zahl hat 
+                digits = Math.Log10(value * -1) '  Überprüfung wieviele Ziffer die Zahl hat 
             End If
 
 
@@ -697,7 +697,7 @@ Device_Close:
     End Sub
 
     '===============================================================================================================
-    '   RÅckgabe der einzustellenden Bandbreite
+    '   Rückgabe der einzustellenden Bandbreite
     '
     '===============================================================================================================
 
