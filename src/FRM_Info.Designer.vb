@@ -64,9 +64,9 @@ Partial Class FRM_Info
         '
         'Lbl_Info_Device
         '
-        Me.Lbl_Info_Device.AutoSize = True
         Me.Lbl_Info_Device.Location = New System.Drawing.Point(150, 15)
         Me.Lbl_Info_Device.Name = "Lbl_Info_Device"
+        Me.Lbl_Info_Device.Size = New System.Drawing.Size(140, 13)
         Me.Lbl_Info_Device.TabIndex = 4
         '
         'Lbl_Info_Serial

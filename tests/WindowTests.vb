@@ -66,6 +66,7 @@ Public Class WindowTests
                          Assert.Equal("OPM Info", info.Text)
                          Assert.True(WaitFor(Function() info.Lbl_Info_Det.Text = "350nm - 1100nm"))
                          Assert.Equal({"OPM500", "12345", "2024-03-15"}, {info.Lbl_Info_Device.Text.TrimEnd(ChrW(10), ChrW(13)), info.Lbl_Info_Serial.Text, info.Lbl_Info_DOF.Text})
+                         Assert.False(info.Lbl_Info_Device.Bounds.IntersectsWith(info.Lbl_Info_Serial.Bounds))
                          info.Btn_Close.PerformClick()
                          Assert.True(info.IsDisposed)
                          Assert.True(Main.Enabled)
